@@ -24,14 +24,14 @@ Public Class SaldoClienteTests
 
     <Fact>
     Public Sub SaldoPagareListsPositiveNotesOncePerLinkedInstalmentInTheSaleCurrency()
-        Assert.Equal({"P-1 1 1000 REALES", "P-1 2 1000 REALES"},
+        Assert.Equal({"P-1 1 1000 REALES", "P-1 2 1000 REALES", "P-3 1 7 DOLARES"},
                      Filas(saldo.SaldoPagare(1, 1), "NUMPAGARE", "CUOTA", "SALDO", "DESMONEDA").OrderBy(Function(f) f))
     End Sub
 
-    ' In dollars at 7.250,50: note 1000 reales at 1450,10 = 200, cheque 1000, invoices 500 and 5 reales = 101 plus 40 dollars.
+    ' In dollars at 7.250,50: notes 1000 reales at 1450,10 = 200 and 7 dollars, cheque 1000, invoices 500 and 5 reales = 101 plus 40 dollars.
     <Fact>
     Public Sub SaldoClienteAddsNotesChequesAndInvoicesInTheAskedCurrency()
-        Assert.Equal({"C-001 PEREZ , JUAN 1341"},
+        Assert.Equal({"C-001 PEREZ , JUAN 1348"},
                      Filas(saldo.SaldoCliente(1, 1, 2, "7.250,50", "2026-06-30"), "NUMCLIENTE", "CLIENTE", "SALDOCLIENTE"))
     End Sub
 
