@@ -130,12 +130,13 @@ Public Class SaldoCliente
         Try
             cmd = New SqlCommand(sql, cnn)
             ' An empty or non-numeric cotizacion throws here; the Catch shows the message and the
-            ' method returns dr as it stood, which is Nothing if no earlier query set it.
+            ' method returns Nothing.
             cmd.Parameters.AddWithValue("@cotizacion", Decimal.Parse(cotizacion, System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture))
             ' A Nothing hastafecha is sent as an empty string.
             cmd.Parameters.AddWithValue("@hastafecha", If(hastafecha, ""))
             dr = cmd.ExecuteReader
         Catch ex As Exception
+            dr = Nothing
             MsgBox(ex.ToString)
         Finally
 
